@@ -1,0 +1,23 @@
+-- Workbench project North: two 8000 controllers and their tags.
+CREATE TABLE Controllers (Name Nvarchar(50));
+INSERT INTO Controllers VALUES ('NAXE1');
+INSERT INTO Controllers VALUES ('NAXE2');
+CREATE TABLE RemoteDeviceMapping (PLC Nvarchar(50), RmtDeviceName Nvarchar(50), AXEPortNo Int, RemoteDevNode Int, RemoteIP Int, RemoteSocket Int, ResponseTimeOut Int, FunctionCode Int, LocalRegSpace Int, LocalRegAddr Int, RemoteRegAddr Int, ScanRate Int, NumberRegs Int, Point_ID Nvarchar(50), CommandDelay Int, PackMethod Int, RemoteDevNode_BU Int, RemoteIP_BU Int, Active Nvarchar(1));
+CREATE TABLE Datf_NAXE1 (Point_ID Nvarchar(50), PLC_Addr Nvarchar(10), Datf Nvarchar(10));
+INSERT INTO Datf_NAXE1 VALUES ('NAXE1_RUN', '000012', 'DO');
+INSERT INTO Datf_NAXE1 VALUES ('PUMP1_START', '000013', 'DO');
+INSERT INTO Datf_NAXE1 VALUES ('PUMP1_OK', '100007', 'DI');
+INSERT INTO Datf_NAXE1 VALUES ('VALVE1_OPEN', '100008', 'DI');
+INSERT INTO Datf_NAXE1 VALUES ('LEVEL1', '300021', 'N16');
+INSERT INTO Datf_NAXE1 VALUES ('FLOW1', '300022', 'F27');
+INSERT INTO Datf_NAXE1 VALUES ('SETPOINT1', '400123', 'N17');
+INSERT INTO Datf_NAXE1 VALUES ('SETPOINT1_RE', '400124', 'N17');
+INSERT INTO Datf_NAXE1 VALUES ('TOTAL_CTR', '400125', 'N17');
+INSERT INTO Datf_NAXE1 VALUES ('NAXE1_TEMP', '400130', 'F27');
+INSERT INTO Datf_NAXE1 VALUES ('Tag25', '300099', 'N16');
+CREATE TABLE Datf_NAXE2 (Point_ID Nvarchar(50), PLC_Addr Nvarchar(10), Datf Nvarchar(10));
+INSERT INTO Datf_NAXE2 VALUES ('NAXE2_RUN', '000020', 'DO');
+INSERT INTO Datf_NAXE2 VALUES ('FAN2_OK', '100030', 'DI');
+INSERT INTO Datf_NAXE2 VALUES ('PRESS2', '300040', 'N16');
+INSERT INTO Datf_NAXE2 VALUES ('SPEED2_RE', '400050', 'N17');
+INSERT INTO Datf_NAXE2 VALUES ('Tag25', '300099', 'N16');

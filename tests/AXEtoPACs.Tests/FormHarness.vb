@@ -1,0 +1,83 @@
+Imports System.IO
+Imports System.Reflection
+Imports Microsoft.Win32
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Opens frmMain as the program does, against the SQL Server stand-in on a free port with a fresh
+''' copy of the sample databases, and answers the dialogs it opens.
+''' </summary>
+Public Class FormHarness
+    Implements IDisposable
+
+    Public ReadOnly Form As frmMain
+    Public ReadOnly DataFolder As String
+    Private ReadOnly listener As Net.Sockets.TcpListener
+
+    Public Sub New()
+        DataFolder = Path.Combine(Path.GetTempPath(), "axe_" & Guid.NewGuid.ToString("N"))
+        listener = SqlServerStandIn.TdsServer.Start(DataFolder, 0)
+        SQL_IF_MOST.default_Server = "127.0.0.1," & CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        SQL_IF_MOST.default_Username = "sa"
+        SQL_IF_MOST.default_Password = "any"
+        Registry.CurrentUser.DeleteSubKeyTree("Software\CalroTix", False)
+        Form = New frmMain
+        Form.Show()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Runs a query on a database of the stand-in and returns its rows as text, columns joined by "|".</summary>
+    Public Function Query(ByVal database As String, ByVal sql As String) As List(Of String)
+        Dim rows As New List(Of String)
+        Using conn As New Data.SqlClient.SqlConnection("server=" & SQL_IF_MOST.default_Server & ";uid=sa;pwd=any;database=" & database)
+            conn.Open()
+            Using rd = New Data.SqlClient.SqlCommand(sql, conn).ExecuteReader()
+                Do While rd.Read()
+                    Dim values(rd.FieldCount - 1) As Object
+                    rd.GetValues(values)
+                    rows.Add(String.Join("|", values))
+                Loop
+            End Using
+        End Using
+        Return rows
+    End Function
+
+    ''' <summary>Runs an action and answers, in turn, each modal dialog it opens; returns the message boxes' texts.</summary>
+    Public Shared Function Answering(ByVal action As Action, ByVal ParamArray answers() As Action(Of Form)) As List(Of String)
+        Dim messages As New List(Of String)
+        Dim pending As New Queue(Of Action(Of Form))(answers)
+        Dim seen As New HashSet(Of Form)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each dlg As Form In Application.OpenForms.Cast(Of Form).ToList
+                    If Not dlg.Modal OrElse Not dlg.Visible OrElse seen.Contains(dlg) Then Continue For
+                    seen.Add(dlg)
+                    Dim text = dlg.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                    If text IsNot Nothing Then messages.Add(CStr(text.GetValue(dlg)))
+                    Dim answer As Action(Of Form) = If(pending.Count > 0, pending.Dequeue(), Press(DialogResult.Cancel))
+                    dlg.BeginInvoke(Sub() answer(dlg))
+                Next
+            End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Dispose()
+        End Try
+        Assert.Empty(pending)
+        Return messages
+    End Function
+
+    ''' <summary>Presses the message box button that gives this result.</summary>
+    Public Shared Function Press(ByVal result As DialogResult) As Action(Of Form)
+        Return Sub(dlg) dlg.Controls.OfType(Of Button).First(Function(b) b.DialogResult = result).PerformClick()
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Form.Dispose()
+        listener.Stop()
+        SQL_IF_MOST.default_Server = ""
+    End Sub
+End Class
