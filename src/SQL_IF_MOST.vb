@@ -12,7 +12,7 @@ Public Class SQL_IF_MOST
     Private Const m_regUserParams As String = "Software\STandard Automation\JALVEZA Workbench\UserParameters"
     Private Const m_regComputerName As String = "System\CurrentControlSet\Control\ComputerName\ComputerName"
 
-    Private Const DB_Prefix As String = "RALREVAN_"
+    Private Const DB_Prefix As String = "MTL_"
     Private Const DB_Postfix As String = "_Project"
 
     ' module level variables to hold property settings

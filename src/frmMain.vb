@@ -632,12 +632,12 @@ Public Class frmMain
             cboPACCtrl.Enabled = False
             txtNodeNumber.Enabled = False
 
+            ' The combo is empty at this point, so SelectedIndex is -1. This call only clears
+            ' the tag lists and used flags and empties the search arrays, also when there is no
+            ' controller. Setting SelectedIndex to 0 below loads the first controller.
+            cboPACCtrl_SelectedIndexChanged(cboPACCtrl, Nothing)
             If myPACs.GetUpperBound(0) > 0 Then
                 btnEditCtrl.Enabled = True
-                ' The combo is empty at this point, so SelectedIndex is -1. This call only clears
-                ' the tag lists and used flags. Setting SelectedIndex to 0 below loads the first
-                ' controller.
-                cboPACCtrl_SelectedIndexChanged(cboPACCtrl, Nothing)
                 For intindex As Integer = 1 To myPACs.GetUpperBound(0)
 
                     cboPACCtrl.Items.Add(myPACs(intindex).Name)

@@ -5,7 +5,7 @@ Public Class frmPACSinfo
 
     ''' <summary>
     ''' Starts at 0, which is chgCancel, until one of the three handlers sets it. The caller reads
-    ''' it after the form hides.
+    ''' it after the dialog closes.
     ''' </summary>
     Public flgApplyChanges As ChgType
 
@@ -109,23 +109,24 @@ Public Class frmPACSinfo
         Next intCtr
 
         flgApplyChanges = ChgType.chgApply
-        Me.Hide()
+        Me.Close()
 
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click, mnuCancel.Click
 
         flgApplyChanges = ChgType.chgCancel
-        ' Hide rather than Close keeps the form and flgApplyChanges readable by the caller. With
+        ' Close ends ShowDialog without disposing the form, so flgApplyChanges stays readable by
+        ' the caller, and enables the main window again (Hide leaves it disabled under Mono). With
         ' ControlBox off, the three button handlers are the only way out.
-        Me.Hide()
+        Me.Close()
 
     End Sub
 
     Private Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete.Click
 
         flgApplyChanges = ChgType.chgDelete
-        Me.Hide()
+        Me.Close()
 
     End Sub
 End Class

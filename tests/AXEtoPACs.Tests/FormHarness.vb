@@ -11,7 +11,7 @@ Imports Microsoft.Win32
 Public Class FormHarness
     Implements IDisposable
 
-    Public ReadOnly Form As frmMain
+    Public Form As frmMain
     Public ReadOnly DataFolder As String
     Private ReadOnly listener As Net.Sockets.TcpListener
 
@@ -22,10 +22,25 @@ Public Class FormHarness
         SQL_IF_MOST.default_Username = "sa"
         SQL_IF_MOST.default_Password = "any"
         Registry.CurrentUser.DeleteSubKeyTree("Software\CalroTix", False)
+        Reopen()
+    End Sub
+
+    ''' <summary>Starts the program again, as a user does, on the same databases.</summary>
+    Public Sub Reopen()
+        If Form IsNot Nothing Then Form.Dispose()
         Form = New frmMain
         Form.Show()
         Application.DoEvents()
     End Sub
+
+    ''' <summary>Raises a control's event as a user's action does, through its protected On... method.</summary>
+    Public Shared Sub Raise(ByVal target As Control, ByVal onMethod As String, ByVal args As EventArgs)
+        target.GetType.GetMethod(onMethod, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {args.GetType}, Nothing).Invoke(target, {args})
+    End Sub
+
+    Public Function Rows(ByVal list As ListView) As String()
+        Return list.Items.Cast(Of ListViewItem).Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))).ToArray
+    End Function
 
     ''' <summary>Runs a query on a database of the stand-in and returns its rows as text, columns joined by "|".</summary>
     Public Function Query(ByVal database As String, ByVal sql As String) As List(Of String)
@@ -70,9 +85,9 @@ Public Class FormHarness
         Return messages
     End Function
 
-    ''' <summary>Presses the message box button that gives this result.</summary>
+    ''' <summary>Answers a message box as its button for this result does.</summary>
     Public Shared Function Press(ByVal result As DialogResult) As Action(Of Form)
-        Return Sub(dlg) dlg.Controls.OfType(Of Button).First(Function(b) b.DialogResult = result).PerformClick()
+        Return Sub(dlg) dlg.DialogResult = result
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
