@@ -58,7 +58,7 @@ Public Class FormHarness
         Return rows
     End Function
 
-    ''' <summary>Runs an action and answers, in turn, each modal dialog it opens; returns the message boxes' texts.</summary>
+    ''' <summary>Runs an action and answers, in turn, each modal dialog it opens (OK once the answers run out); returns the message boxes' texts.</summary>
     Public Shared Function Answering(ByVal action As Action, ByVal ParamArray answers() As Action(Of Form)) As List(Of String)
         Dim messages As New List(Of String)
         Dim pending As New Queue(Of Action(Of Form))(answers)
@@ -71,7 +71,7 @@ Public Class FormHarness
                     seen.Add(dlg)
                     Dim text = dlg.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                     If text IsNot Nothing Then messages.Add(CStr(text.GetValue(dlg)))
-                    Dim answer As Action(Of Form) = If(pending.Count > 0, pending.Dequeue(), Press(DialogResult.Cancel))
+                    Dim answer As Action(Of Form) = If(pending.Count > 0, pending.Dequeue(), Press(DialogResult.OK))
                     dlg.BeginInvoke(Sub() answer(dlg))
                 Next
             End Sub

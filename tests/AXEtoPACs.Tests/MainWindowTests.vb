@@ -122,7 +122,7 @@ Public Class MainWindowTests
             Assert.Equal("PAC1", f.cboPACCtrl.Text)
             Assert.Equal("4", f.txtNodeNumber.Text)
 
-            Dim msgs = FormHarness.Answering(Sub() f.btnNewCtrl.PerformClick(), Fill("pac1", "5", "5", "127.0.0.2", ""), FormHarness.Press(DialogResult.OK))
+            Dim msgs = FormHarness.Answering(Sub() f.btnNewCtrl.PerformClick(), Fill("pac1", "5", "5", "127.0.0.2", ""))
             Assert.Equal({"PACS Controller name already exists." & vbCr & vbCr & "Use edit to change this value."}, msgs)
             FormHarness.Answering(Sub() f.btnNewCtrl.PerformClick(), Sub(d) CType(d, frmPACSinfo).btnCancel.PerformClick())
             Assert.Single(h.Query("MTL_OCPCCMSTR", "select * from PACS_Ctrl_Def"))
@@ -136,16 +136,14 @@ Public Class MainWindowTests
             Dim cases = {({"", "1", "5", "127.0.0.1", ""}), ({"PA C", "1", "5", "127.0.0.1", ""}), ({"PAC1", "x", "5", "127.0.0.1", ""}),
                          ({"PAC1", "255", "5", "127.0.0.1", ""}), ({"PAC1", "1", "x", "127.0.0.1", ""}), ({"PAC1", "1", "32768", "127.0.0.1", ""}),
                          ({"PAC1", "1", "5", "", ""}), ({"PAC1", "1", "5", "127.0.0.256", ""}), ({"PAC1", "1", "5", "127.0.0.1", "127.0.1"})}
-            Dim answers As New List(Of Action(Of Form)) From {
-                Sub(d)
-                    For Each c In cases
-                        Fill(c(0), c(1), c(2), c(3), c(4))(d)
-                        focus.Add(d.ActiveControl.Name)
-                    Next
-                    CType(d, frmPACSinfo).btnCancel.PerformClick()
-                End Sub}
-            answers.AddRange(Enumerable.Repeat(FormHarness.Press(DialogResult.OK), cases.Length))
-            Dim msgs = FormHarness.Answering(Sub() h.Form.btnNewCtrl.PerformClick(), answers.ToArray)
+            Dim msgs = FormHarness.Answering(Sub() h.Form.btnNewCtrl.PerformClick(),
+                                             Sub(d)
+                                                 For Each c In cases
+                                                     Fill(c(0), c(1), c(2), c(3), c(4))(d)
+                                                     focus.Add(d.ActiveControl.Name)
+                                                 Next
+                                                 CType(d, frmPACSinfo).btnCancel.PerformClick()
+                                             End Sub)
             Dim ipMsg = "The Remote IP Address must be in the form xxx.xxx.xxx.xxx" & vbCr & "where each value for xxx must be between 0 and 255."
             Assert.Equal({"PACs controller name cannot be blank." & vbCr & vbCr & "Click 'Cancel' to exit with no changes.", "PACs controller name cannot contain spaces.",
                           "Node number must be numeric.", "Node number must be greater than 0 and less than 255.", "Scan rate must be numeric.",
