@@ -1019,7 +1019,7 @@ Public Class frmMain
                             inNewItem.SubItems.Add(cboControllers.Text)
                             inNewItem.SubItems.Add(inOldITem.Text)
                             inNewItem.SubItems.Add(i.ToString.PadLeft(5, "0"c))
-                            inNewItem.SubItems.Add(inOldITem.SubItems.Item(1))
+                            inNewItem.SubItems.Add(inOldITem.SubItems.Item(1).Text)
                             inNewItem.SubItems.Add(strRW)
                             btnSave.Enabled = True
                             btnBuild.Enabled = False
@@ -1384,7 +1384,7 @@ Public Class frmMain
                             inNewItem.SubItems.Add(cboControllers.Text)
                             inNewItem.SubItems.Add(inOldITem.Text)
                             inNewItem.SubItems.Add(inAddrValue.ToString.PadLeft(5, "0"c))
-                            inNewItem.SubItems.Add(inOldITem.SubItems.Item(1))
+                            inNewItem.SubItems.Add(inOldITem.SubItems.Item(1).Text)
                             inNewItem.SubItems.Add(strRW)
                             btnSave.Enabled = True
                             btnBuild.Enabled = False

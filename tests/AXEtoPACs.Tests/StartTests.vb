@@ -13,4 +13,14 @@ Public Class StartTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FailingStatement_ShowsTheServersErrorText()
+        Using h As New FormHarness
+            h.Query("MTL_OCPCCMSTR", "insert into projects values ('Zulu', 'Y')")
+            h.Reopen()
+            Assert.StartsWith("Error attempting to read data from database.  Err: Database 'MTL_Zulu_Project' does not exist. Make sure that the name is entered correctly.",
+                              FormHarness.Answering(Sub() h.Form.cboProjects.Text = "Zulu").Single)
+        End Using
+    End Sub
+
 End Class
