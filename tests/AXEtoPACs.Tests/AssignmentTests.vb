@@ -159,9 +159,8 @@ Public Class AssignmentTests
     <Fact>
     Public Sub ChoosingPacsController_ListsItsSavedRowsAndMarksTheirAddressesUsed()
         Using h = Opened("insert into PACS_Ctrl_Def (PACSName, NodeNumber, ScanRate, IPAddr1, IPAddr2, IPAddr3, IPAddr4) values ('PAC2', 9, 5, '127.0.0.3', '', '', '')")
-            For Each row In {"'%R', 'North', 'NAXE1', 'FLOW1', 104, '300022 F', 'R'", "'%Q', 'North', 'NAXE1', 'NAXE1_RUN', 19, '000012', 'W'"}
-                h.Query("MTL_OCPCCMSTR", "insert into PACS_Data (PACSName, DataType, AssocProj, AssocAXE, Tagname, PACAddress, RegAddress, RWFlag) values ('PAC1', " & row & ")")
-            Next
+            h.Query("MTL_OCPCCMSTR", "insert into PACS_Data (PACSName, DataType, AssocProj, AssocAXE, Tagname, PACAddress, RegAddress, RWFlag) values ('PAC1', '%R', 'North', 'NAXE1', 'FLOW1', 104, '300022 F', 'R')")
+            h.Query("MTL_OCPCCMSTR", "insert into PACS_Data (PACSName, DataType, AssocProj, AssocAXE, Tagname, PACAddress, RegAddress, RWFlag) values ('PAC1', '%Q', 'North', 'NAXE1', 'NAXE1_RUN', 19, '000012', 'W')")
             Dim f = h.Form
             f.cboPACCtrl.Text = "PAC2"
             Assert.Equal("9", f.txtNodeNumber.Text)

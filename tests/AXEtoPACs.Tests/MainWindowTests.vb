@@ -1,6 +1,7 @@
 Public Class MainWindowTests
 
-    Private Const NewPac As String = "insert into PACS_Ctrl_Def (PACSName, NodeNumber, ScanRate, IPAddr1, IPAddr2, IPAddr3, IPAddr4) values ('{0}', 3, 5, '127.0.0.1', '', '', '')"
+    Private Const NewPac1 As String = "insert into PACS_Ctrl_Def (PACSName, NodeNumber, ScanRate, IPAddr1, IPAddr2, IPAddr3, IPAddr4) values ('PAC1', 3, 5, '127.0.0.1', '', '', '')"
+    Private Const NewPac2 As String = "insert into PACS_Ctrl_Def (PACSName, NodeNumber, ScanRate, IPAddr1, IPAddr2, IPAddr3, IPAddr4) values ('PAC2', 3, 5, '127.0.0.1', '', '', '')"
 
     Private Shared Function GetData(ByVal h As FormHarness, ByVal choice As RadioButton, Optional ByVal filter As String = "*") As String()
         choice.Checked = True
@@ -12,7 +13,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub ChoosingProjectAndController_ListsControllersAndReadsReservedArea()
         Using h As New FormHarness
-            h.Query("MTL_OCPCCMSTR", String.Format(NewPac, "PAC1"))
+            h.Query("MTL_OCPCCMSTR", NewPac1)
             h.Query("MTL_OCPCCMSTR", "insert into PACS_Assoc_AXEs (PACSName, AssocProj, AssocAXE, StartAI, EndAI, StartDI, EndDI) values ('PAC1', 'South', 'SAXE2', 100, 200, 10, 20)")
             h.Reopen()
             Dim f = h.Form
@@ -66,11 +67,10 @@ Public Class MainWindowTests
     <Fact>
     Public Sub GetData_LeavesOutTagsAssignedOnTheCurrentPacsController()
         Using h As New FormHarness
-            h.Query("MTL_OCPCCMSTR", String.Format(NewPac, "PAC1"))
-            For Each row As String In {"'%Q', 'North', 'NAXE1', 'PUMP1_START', 20, '000013', 'W'", "'%R', 'North', 'NAXE1', 'LEVEL1', 104, '300021', 'R'",
-                                       "'%R', 'North', 'NAXE2', 'FLOW1', 105, '300022 F', 'R'"}
-                h.Query("MTL_OCPCCMSTR", "insert into PACS_Data (PACSName, DataType, AssocProj, AssocAXE, Tagname, PACAddress, RegAddress, RWFlag) values ('PAC1', " & row & ")")
-            Next
+            h.Query("MTL_OCPCCMSTR", NewPac1)
+            h.Query("MTL_OCPCCMSTR", "insert into PACS_Data (PACSName, DataType, AssocProj, AssocAXE, Tagname, PACAddress, RegAddress, RWFlag) values ('PAC1', '%Q', 'North', 'NAXE1', 'PUMP1_START', 20, '000013', 'W')")
+            h.Query("MTL_OCPCCMSTR", "insert into PACS_Data (PACSName, DataType, AssocProj, AssocAXE, Tagname, PACAddress, RegAddress, RWFlag) values ('PAC1', '%R', 'North', 'NAXE1', 'LEVEL1', 104, '300021', 'R')")
+            h.Query("MTL_OCPCCMSTR", "insert into PACS_Data (PACSName, DataType, AssocProj, AssocAXE, Tagname, PACAddress, RegAddress, RWFlag) values ('PAC1', '%R', 'North', 'NAXE2', 'FLOW1', 105, '300022 F', 'R')")
             h.Reopen()
             Assert.Equal({"FLOW1", "NAXE1_RUN", "NAXE1_TEMP", "PUMP1_OK", "SETPOINT1", "SETPOINT1_RE", "TOTAL_CTR", "VALVE1_OPEN"}, GetData(h, h.Form.rdbAllTags))
         End Using
@@ -156,7 +156,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub EditController_FillsTheDialogLocksTheNameAndUpdatesTheRow()
         Using h As New FormHarness
-            h.Query("MTL_OCPCCMSTR", String.Format(NewPac, "PAC1"))
+            h.Query("MTL_OCPCCMSTR", NewPac1)
             h.Reopen()
             Dim shown As String = ""
             FormHarness.Answering(Sub() h.Form.btnEditCtrl.PerformClick(),
@@ -174,8 +174,8 @@ Public Class MainWindowTests
     <Fact>
     Public Sub DeleteController_AsksThenRemovesItsRowsAndSelectsTheNext()
         Using h As New FormHarness
-            h.Query("MTL_OCPCCMSTR", String.Format(NewPac, "PAC1"))
-            h.Query("MTL_OCPCCMSTR", String.Format(NewPac, "PAC2"))
+            h.Query("MTL_OCPCCMSTR", NewPac1)
+            h.Query("MTL_OCPCCMSTR", NewPac2)
             h.Query("MTL_OCPCCMSTR", "insert into PACS_Data (PACSName, DataType, AssocProj, AssocAXE, Tagname, PACAddress, RegAddress, RWFlag) values ('PAC1', '%R', 'North', 'NAXE1', 'LEVEL1', 104, '300021', 'R')")
             h.Reopen()
             Dim f = h.Form
