@@ -125,8 +125,12 @@ Public Class SQL_IF_MOST
             Exit Function
         End If
 
-        If m_ConnStr = "" Then
-            m_ConnStr = "server=" & m_Server & ";uid=" & m_Username & ";pwd=" & m_Password & ";database=" & m_Database
+        Dim connStr As String = "server=" & m_Server & ";uid=" & m_Username & ";pwd=" & m_Password & ";database=" & m_Database
+        If m_ConnStr <> connStr Then
+            ' Another server, login or database: the next statement opens a new connection.
+            If Not m_DBConn Is Nothing Then m_DBConn.Close()
+            m_DBConn = Nothing
+            m_ConnStr = connStr
         End If
 
         If m_DBConn Is Nothing Then
@@ -135,6 +139,7 @@ Public Class SQL_IF_MOST
                 m_DBConn.ConnectionString = m_ConnStr
                 m_DBConn.Open()
             Catch ex As Exception
+                m_DBConn = Nothing
                 retError = "Error establishing connection to database.  Err: " & ex.Message
                 LogError(retError, EventLogEntryType.Error, , False)
                 Exit Function
@@ -213,11 +218,11 @@ Public Class SQL_IF_MOST
                 Try
                     myCr = Registry.CurrentUser.OpenSubKey(m_regUserParams, False).GetValue("CPU").ToString
                     If DeCrypt_Password(myCr, m_Username, CPUNameFromRegistry) = False Then
-                        m_Username = "sa"
+                        m_Username = ""
                     End If
                     UserNameFromRegistry = m_Username
                 Catch ex As Exception
-                    m_Username = "sa"
+                    m_Username = ""
                 End Try
 
             Else
@@ -232,11 +237,11 @@ Public Class SQL_IF_MOST
                 Try
                     myCr = Registry.CurrentUser.OpenSubKey(m_regUserParams, False).GetValue("Memory").ToString
                     If DeCrypt_Password(myCr, m_Password, CPUNameFromRegistry) = False Then
-                        m_Password = "<default-password>"
+                        m_Password = ""
                     End If
                     PasswordFromRegistry = m_Password
                 Catch ex As Exception
-                    m_Password = "<default-password>"
+                    m_Password = ""
                 End Try
 
             Else

@@ -23,4 +23,36 @@ Public Class StartTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Connection_HasNoBuiltInLoginAndOpensAgainAfterAFailedOpen()
+        ' No login on the command line and none in the registry.
+        SQL_IF_MOST.default_Username = ""
+        SQL_IF_MOST.default_Password = ""
+        Dim conn As New SQL_IF_MOST
+        Assert.Equal({"", ""}, {conn.UserName, conn.Password})
+
+        ' The server is briefly unavailable: it closes the connection at once.
+        Dim closing As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        closing.Start()
+        closing.BeginAcceptTcpClient(Sub(r) closing.EndAcceptTcpClient(r).Close(), Nothing)
+        Dim port = CType(closing.LocalEndpoint, Net.IPEndPoint).Port
+        conn.ServerName = "127.0.0.1," & port
+        conn.Database = "MTL_OCPCCMSTR"
+        conn.SQLString = "select Name from projects where Active = 'Y'"
+        Dim errMsg As String = Nothing
+        Assert.False(conn.RunSQL(errMsg))
+        Assert.StartsWith("Error establishing connection to database.", errMsg)
+        closing.Stop()
+        ' The client's pool keeps a failed open's error for some seconds; clearing it stands for that wait.
+        Data.SqlClient.SqlConnection.ClearAllPools()
+
+        Dim server = SqlServerStandIn.TdsServer.Start(IO.Path.Combine(IO.Path.GetTempPath(), "axe_" & Guid.NewGuid.ToString("N")), port)
+        Try
+            Assert.True(conn.RunSQL(errMsg), errMsg)
+            Assert.True(conn.RetData.Read())
+        Finally
+            server.Stop()
+        End Try
+    End Sub
+
 End Class
