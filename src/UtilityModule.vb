@@ -28,7 +28,7 @@ Module UtilityModule
                     lclAppName = "WB_Utils"
                 End If
                 Try
-                    EventLog.CreateEventSource(AppName, "JALVEZA")
+                    EventLog.CreateEventSource(lclAppName, "JALVEZA")
                 Catch
                 End Try
                 firstPass = False
@@ -107,12 +107,12 @@ Module UtilityModule
         For X = 1 To 3
             SubStr = FCN_Token(IPString, ".")
             ' length check to limit conversion of enormous numbers
-            If Len(SubStr) <= 3 AndAlso FCN_CheckNumeric(SubStr) Then
+            If Len(SubStr) <= 3 AndAlso FCN_CheckNumeric(SubStr, False) Then
                 IPNumeric(X) = CLng(SubStr)
             End If
         Next
 
-        If FCN_CheckNumeric(IPString) Then
+        If Len(Trim$(IPString)) <= 3 AndAlso FCN_CheckNumeric(IPString, False) Then
             IPNumeric(4) = CInt(IPString)
         End If
 
@@ -167,7 +167,7 @@ Module UtilityModule
             Return (tmp)
         End If
 
-        pz = tmp.IndexOf(search, 1)
+        pz = tmp.IndexOf(search)
 
         If pz >= 0 Then
             FCN_Token = tmp.Substring(0, pz)

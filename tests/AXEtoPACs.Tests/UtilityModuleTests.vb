@@ -8,7 +8,7 @@ Public Class UtilityModuleTests
         Assert.Equal(167772161UI, outNum)
         Assert.Equal("", errMsg)
 
-        For Each bad As String In {"10.0.256.1", "10.0.1"}
+        For Each bad As String In {"10.0.256.1", "10.0.1", "10.0.0.-", "-.0.0.1", "10.0.0.99999999999"}
             Assert.False(FCN_VerifyIPAddress(bad, outIP, outNum, errMsg))
             Assert.Equal("", outIP)
             Assert.StartsWith("The Remote IP Address must be in the form xxx.xxx.xxx.xxx", errMsg)
