@@ -174,12 +174,13 @@ Public Class frmMain
             End With
             ' The flag is set before selecting the first project, so that selection runs the
             ' controller query. Earlier selection events during the fill are ignored. With no
-            ' active projects, Items(0) raises and the program ends.
+            ' active projects, Items(0) raises and the program shows the error and ends.
             bolLoadDone = True
             cboProjects.Text = CStr(cboProjects.Items(0))
 
         Catch ex As Exception
             ErrMsg = "Error reading project names.  Err: " & ex.Message & vbCr & "Program exiting."
+            LogError(ErrMsg, EventLogEntryType.Error, "", True)
             End
         End Try
 
@@ -1025,7 +1026,7 @@ Public Class frmMain
                             btnBuild.Enabled = False
                         Else
                             MessageBox.Show("Insufficient room to add all %Q tags.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                            Exit Sub
+                            Exit For
                         End If
                     End If
                 Next
@@ -1390,7 +1391,7 @@ Public Class frmMain
                             btnBuild.Enabled = False
                         Else
                             MessageBox.Show("Insufficient room to add all %R tags.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                            Exit Sub
+                            Exit For
                         End If
                     End If
                 Next
@@ -1412,7 +1413,7 @@ Public Class frmMain
             myMiniDB = New SQL_IF_MOST(myMstrDBConn)
             myMiniDB.Database = "MTL_OCPCCMSTR"
             ' Check for range overlap with other data.
-            myMiniDB.SQLString = "Select * from PACS_Assoc_AXEs where PACSName like 'Field01' and ((AssocProj not like 'Field02') and (AssocAXE not like 'Field03')) and (((StartAI >= Field04) and (StartAI <= Field05)) or ((EndAI >= Field04) and (EndAI <= Field05)))".Replace("Field01", FCN_SqlText(cboPACCtrl.Text))
+            myMiniDB.SQLString = "Select * from PACS_Assoc_AXEs where PACSName like 'Field01' and not ((AssocProj like 'Field02') and (AssocAXE like 'Field03')) and ((StartAI <= Field05) and (EndAI >= Field04))".Replace("Field01", FCN_SqlText(cboPACCtrl.Text))
             myMiniDB.SQLString = myMiniDB.SQLString.Replace("Field02", FCN_SqlText(cboProjects.Text))
             myMiniDB.SQLString = myMiniDB.SQLString.Replace("Field03", FCN_SqlText(cboControllers.Text))
             ' CInt raises on text that is not numeric, so the save stops here with a logged error.
@@ -1432,7 +1433,7 @@ Public Class frmMain
                 Exit Sub
 
             Loop
-            myMiniDB.SQLString = "Select * from PACS_Assoc_AXEs where PACSName like 'Field01' and ((AssocProj not like 'Field02') and (AssocAXE not like 'Field03')) and (((StartDI >= Field04) and (StartDI <= Field05)) or ((EndDI >= Field04) and (EndDI <= Field05)))".Replace("Field01", FCN_SqlText(cboPACCtrl.Text))
+            myMiniDB.SQLString = "Select * from PACS_Assoc_AXEs where PACSName like 'Field01' and not ((AssocProj like 'Field02') and (AssocAXE like 'Field03')) and ((StartDI <= Field05) and (EndDI >= Field04))".Replace("Field01", FCN_SqlText(cboPACCtrl.Text))
             myMiniDB.SQLString = myMiniDB.SQLString.Replace("Field02", FCN_SqlText(cboProjects.Text))
             myMiniDB.SQLString = myMiniDB.SQLString.Replace("Field03", FCN_SqlText(cboControllers.Text))
             myMiniDB.SQLString = myMiniDB.SQLString.Replace("Field04", CInt(txtPCQStart.Text).ToString)
@@ -1622,10 +1623,10 @@ Public Class frmMain
                     inNetD = New SQL_IF_MOST(myMstrDBConn)
                     inNetD.Proj_Database = curproj
                     ' Rows are ordered by project, so each project's old mapping records for this
-                    ' controller are deleted once, before its first insert. The pattern PLCName%
-                    ' also matches the _1 to _4 device names and the clock records, so a rebuild
-                    ' replaces everything an earlier build wrote.
-                    inNetD.SQLString = "Delete from RemoteDeviceMapping where RmtDeviceName like 'Field01'".Replace("Field01", FCN_SqlText(PLCName & "%"))
+                    ' controller are deleted once, before its first insert. The _1 to _4 device
+                    ' names also hold the clock records, so a rebuild replaces everything an
+                    ' earlier build wrote, and no other PACS controller's devices.
+                    inNetD.SQLString = "Delete from RemoteDeviceMapping where RmtDeviceName in ('Field01_1', 'Field01_2', 'Field01_3', 'Field01_4')".Replace("Field01", FCN_SqlText(PLCName))
                     If Not inNetD.RunSQL(strStatus) Then Throw New ArgumentException("Error removing PACs Device from " & curproj & "." & vbCr & "Err: " & strStatus)
 
                 End If
@@ -1928,6 +1929,7 @@ Public Class frmMain
                 Loop
             Catch ex As Exception
                 LogError("Error writing Variable Import file.  Err: " & ex.Message, EventLogEntryType.Error, "", True)
+                hStream.Close()
                 Exit Sub
             End Try
             hStream.Close()

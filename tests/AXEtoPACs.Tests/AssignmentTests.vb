@@ -60,6 +60,14 @@ Public Class AssignmentTests
             SetArea(f, "35", "45", "300", "400")
             Assert.StartsWith("This range of %Q addresses conflicts with the range used in the SAXE1 controller",
                               FormHarness.Answering(Sub() f.btnSaveAXE.PerformClick()).Single)
+            ' A range inside another's, and another controller's range in the same project, conflict too.
+            SetArea(f, "50", "60", "160", "170")
+            Assert.StartsWith("This range of %R addresses conflicts with the range used in the SAXE1 controller",
+                              FormHarness.Answering(Sub() f.btnSaveAXE.PerformClick()).Single)
+            h.Query("MTL_OCPCCMSTR", "insert into PACS_Assoc_AXEs (PACSName, AssocProj, AssocAXE, StartAI, EndAI, StartDI, EndDI) values ('PAC1', 'North', 'NAXE2', 500, 600, 70, 80)")
+            SetArea(f, "50", "60", "550", "700")
+            Assert.StartsWith("This range of %R addresses conflicts with the range used in the NAXE2 controller in the North project.",
+                              FormHarness.Answering(Sub() f.btnSaveAXE.PerformClick()).Single)
             SetArea(f, "50", "60", "300", "400")
             Assert.Empty(FormHarness.Answering(Sub() f.btnSaveAXE.PerformClick()))
             Assert.False(f.btnSaveAXE.Enabled)
@@ -187,6 +195,8 @@ Public Class AssignmentTests
             Drop(h, f.lvwRTags, "4", "NAXE1_TEMP")
             Drop(h, f.lvwRTags, "3", "LEVEL1")
             f.btnSave.PerformClick()
+            ' A device of another PACS controller whose name starts the same is left alone.
+            h.Query("MTL_North_Project", "insert into RemoteDeviceMapping (PLC, RmtDeviceName, Point_ID) values ('NAXE2', 'AutoPAC_PAC10_2', 'PRESS2')")
             For run As Integer = 1 To 2
                 Dim msg = FormHarness.Answering(Sub() f.btnBuild.PerformClick()).Single
                 Assert.StartsWith("Created 4 Remote Modbus values for 2 device(s)." & vbCr & vbCr & "Variable import data written to ", msg)
@@ -201,7 +211,8 @@ Public Class AssignmentTests
                           "NAXE1|AutoPAC_PAC1_1|133|3|2130706433|502|255|16|3|300002|400100|5|1|NAXE1_CLK|0|0|0|0|Y",
                           "NAXE1|AutoPAC_PAC1_2|133|4|2130706434|502|255|16|3|300002|400101|5|1|NAXE1_CLK|0|0|0|0|N"},
                          h.Query("MTL_North_Project", "select * from RemoteDeviceMapping where RmtDeviceName like '%1' or Point_ID in ('NAXE1_RUN', 'NAXE1_CLK')").ToArray)
-            Assert.Equal(10, h.Query("MTL_North_Project", "select * from RemoteDeviceMapping").Count)
+            Assert.Equal(11, h.Query("MTL_North_Project", "select * from RemoteDeviceMapping").Count)
+            Assert.Equal({"AutoPAC_PAC10_2"}, h.Query("MTL_North_Project", "select RmtDeviceName from RemoteDeviceMapping where PLC = 'NAXE2'").ToArray)
         End Using
     End Sub
 
