@@ -25,13 +25,13 @@ Public Class frmMain
     ''' Indexed directly by PLC address, 1 to 32000, with index 0 unused. A float in %R marks its
     ''' stored address and the next one.
     ''' </summary>
-    Dim PACSQUsed(32000) As Boolean
+    Dim PACSQUsed(PACS_Res_MaxVal) As Boolean
     ''' <summary>
     ''' Sorted "Project_Controller_Tagname" keys for everything in lvwQTags, used to hide and refuse
     ''' tags already assigned.
     ''' </summary>
     Dim PACSQArray() As String
-    Dim PACSRused(32000) As Boolean
+    Dim PACSRused(PACS_Res_MaxVal) As Boolean
     Dim PACSRArray() As String
     ''' <summary>
     ''' Last sorted column for ListView1, lvwQTags and lvwRTags, in that order. -1 means none yet.
@@ -73,8 +73,8 @@ Public Class frmMain
             Next
         End If
 
-        ToolTip1.SetToolTip(txtPCRStart, "Valid entries are " & 1.ToString & " to " & 32000.ToString)
-        ToolTip1.SetToolTip(txtPCQStart, "Valid entries are " & 1.ToString & " to " & 32000.ToString)
+        ToolTip1.SetToolTip(txtPCRStart, "Valid entries are " & PACS_Res_MinVal.ToString & " to " & PACS_Res_MaxVal.ToString)
+        ToolTip1.SetToolTip(txtPCQStart, "Valid entries are " & PACS_Res_MinVal.ToString & " to " & PACS_Res_MaxVal.ToString)
         ToolTip1.SetToolTip(txtPCREnd, "Value must be greater than start value")
         ToolTip1.SetToolTip(txtPCQEnd, "Value must be greater than start value")
 
@@ -94,7 +94,7 @@ Public Class frmMain
         Dim rStr As String
         Try
             ' A missing key or value leaves rStr empty, so the startup path is used instead.
-            rStr = Registry.LocalMachine.OpenSubKey("Software\CalroTix\OCPCC Workbench\FileLocations", False).GetValue("Temp", "").ToString
+            rStr = Registry.LocalMachine.OpenSubKey("Software\CalroTix\OCPCC Workbench\FileLocations", False).GetValue(regTempLoc, "").ToString
         Catch ex As Exception
             rStr = ""
         End Try
@@ -189,7 +189,7 @@ Public Class frmMain
         FCN_GetPACCtrls()
 
         Try
-            rStr = Registry.CurrentUser.OpenSubKey("Software\CalroTix\OCPCC Workbench\UserParameters", True).GetValue("PACS_Ctrl", "").ToString
+            rStr = Registry.CurrentUser.OpenSubKey("Software\CalroTix\OCPCC Workbench\UserParameters", True).GetValue(regLastPACs, "").ToString
         Catch ex As Exception
             rStr = ""
         End Try
@@ -204,7 +204,7 @@ Public Class frmMain
         End If
 
         Try
-            rStr = Registry.CurrentUser.OpenSubKey("Software\CalroTix\OCPCC Workbench\UserParameters", True).GetValue("AXE_to_PACS_Proj_Ctrl", "").ToString
+            rStr = Registry.CurrentUser.OpenSubKey("Software\CalroTix\OCPCC Workbench\UserParameters", True).GetValue(regLastProjCtrl, "").ToString
         Catch ex As Exception
             rStr = ""
         End Try
@@ -571,8 +571,8 @@ Public Class frmMain
     End Sub
 
     Private Sub txtFilter_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtFilter.KeyDown
-        ' Key code 13 is Enter, so pressing it in the filter runs the same query as the button.
-        If e.KeyCode = 13 Then btnGetData_Click(sender, CType(Nothing, System.EventArgs))
+        ' Pressing Enter in the filter runs the same query as the button.
+        If e.KeyCode = Keys.Enter Then btnGetData_Click(sender, Nothing)
     End Sub
 
 
@@ -882,7 +882,7 @@ Public Class frmMain
                 ' Names are compared case-insensitively against existing controllers, using the
                 ' trimmed text from the dialog.
                 If StrComp(dlgObj.txtName.Text.Trim, myPACs(inIndex).Name, CompareMethod.Text) = 0 Then
-                    MessageBox.Show("PACS Controller name already exists." & vbCr & vbCr & "Use edit to change this value.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show("PACS Controller name already exists." & vbCr & vbCr & "Use edit to change this value.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
                 End If
             Next inIndex
@@ -899,7 +899,7 @@ Public Class frmMain
             myDBConn.SQLString = myDBConn.SQLString.Replace("Field06", FCN_SqlText(dlgObj.txtIP4.Text))
             myDBConn.SQLString = myDBConn.SQLString.Replace("Field07", FCN_SqlText(dlgObj.txtScanRate.Text))
             If Not myDBConn.RunSQL(inErr) Then
-                MessageBox.Show(inErr, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(inErr, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Else
                 LogError("Created new PACS controller: " & dlgObj.txtName.Text & ", Node: " & dlgObj.txtNode.Text & ", Scan Rate: " & dlgObj.txtScanRate.Text & ", IP1: " & dlgObj.txtIP1.Text & ", IP2: " & dlgObj.txtIP2.Text & ", IP3: " & dlgObj.txtIP3.Text & ", IP4: " & dlgObj.txtIP4.Text, EventLogEntryType.Information, "", False)
                 FCN_GetPACCtrls()
@@ -926,7 +926,7 @@ Public Class frmMain
                 If inRegType = -1 Then
                     inRegType = CType(inItem.SubItems.Item(1).Text.Substring(0, 6), Integer) \ 100000
                 ElseIf inRegType <> CType(inItem.SubItems.Item(1).Text.Substring(0, 6), Integer) \ 100000 Then
-                    MessageBox.Show("All tags being mapped must be in the same register space.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    MessageBox.Show("All tags being mapped must be in the same register space.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
             Next
@@ -1025,7 +1025,7 @@ Public Class frmMain
                             btnSave.Enabled = True
                             btnBuild.Enabled = False
                         Else
-                            MessageBox.Show("Insufficient room to add all %Q tags.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            MessageBox.Show("Insufficient room to add all %Q tags.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit For
                         End If
                     End If
@@ -1079,7 +1079,7 @@ Public Class frmMain
                     myDBConn.SQLString = myDBConn.SQLString.Replace("Field06", FCN_SqlText(dlgObj.txtIP4.Text))
                     myDBConn.SQLString = myDBConn.SQLString.Replace("Field07", FCN_SqlText(dlgObj.txtScanRate.Text))
                     If Not myDBConn.RunSQL(strStatus) Then
-                        MessageBox.Show(strStatus, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        MessageBox.Show(strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Else
 
                         LogError("Edited PACS controller: " & dlgObj.txtName.Text & ", Node: " & dlgObj.txtNode.Text & ", Scan Rate: " & dlgObj.txtScanRate.Text & ", IP1: " & dlgObj.txtIP1.Text & ", IP2: " & dlgObj.txtIP2.Text & ", IP3: " & dlgObj.txtIP3.Text & ", IP4: " & dlgObj.txtIP4.Text, EventLogEntryType.Information, "", False)
@@ -1088,14 +1088,14 @@ Public Class frmMain
                         cboPACCtrl.Enabled = True
                     End If
                 ElseIf dlgObj.flgApplyChanges = frmPACSinfo.ChgType.chgDelete Then
-                    If MessageBox.Show("Are you sure you want to delete " & myPACs(inIndex).Name & "?", "PACS Controller", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+                    If MessageBox.Show("Are you sure you want to delete " & myPACs(inIndex).Name & "?", MsgBoxTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                         myDBConn = New SQL_IF_MOST(myMstrDBConn)
                         myDBConn.Database = "MTL_OCPCCMSTR"
                         myDBConn.SQLString = "Delete from  PACS_Ctrl_Def where PACSName like 'Field01'"
 
                         myDBConn.SQLString = myDBConn.SQLString.Replace("Field01", FCN_SqlText(dlgObj.txtName.Text))
                         If Not myDBConn.RunSQL(strStatus) Then
-                            MessageBox.Show(strStatus, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            MessageBox.Show(strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Else
                             ' Removing a controller also removes all of its tag assignments. The
                             ' assignments are deleted only after the controller row is gone.
@@ -1103,7 +1103,7 @@ Public Class frmMain
 
                             myDBConn.SQLString = myDBConn.SQLString.Replace("Field01", FCN_SqlText(dlgObj.txtName.Text))
                             If Not myDBConn.RunSQL(strStatus) Then
-                                MessageBox.Show(strStatus, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                MessageBox.Show(strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Else
                                 LogError("Deleted PACS controller: " & dlgObj.txtName.Text, EventLogEntryType.Information, "", False)
                                 FCN_GetPACCtrls()
@@ -1155,14 +1155,14 @@ Public Class frmMain
         If inText.Text.Trim = "" Then Exit Sub
 
         If Not FCN_CheckNumeric(inText.Text, False) Then
-            MessageBox.Show("The " & inType & " start value must be numeric.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("The " & inType & " start value must be numeric.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             inText.Focus()
             e.Cancel = True
         Else
             inValue = CInt(inText.Text)
             ' Limits of 1 to 32000 match the used-flag arrays, whose indexes run from 0 to 32000.
-            If inValue < 1 Or inValue > 32000 Then
-                MessageBox.Show("The " & inType & " start value must between " & 1.ToString & " and " & 32000.ToString, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            If inValue < PACS_Res_MinVal Or inValue > PACS_Res_MaxVal Then
+                MessageBox.Show("The " & inType & " start value must between " & PACS_Res_MinVal.ToString & " and " & PACS_Res_MaxVal.ToString, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 inText.Focus()
                 e.Cancel = True
 
@@ -1180,28 +1180,28 @@ Public Class frmMain
             txtPCRStart.Text.Trim = "" Or _
             txtPCQEnd.Text.Trim = "" Or _
             txtPCQStart.Text.Trim = "" Then
-            MessageBox.Show("You must complete the starting and ending addresses for this controller before you can continue.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("You must complete the starting and ending addresses for this controller before you can continue.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             txtPCRStart.Focus()
         ElseIf btnSaveAXE.Enabled Then
             MessageBox.Show("The starting adress and end address have changed." & vbCr & vbCr & _
                       "You must save these addresses before you can map any data to the PACS controller.", _
-                      "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                      MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
             btnSaveAXE.Focus()
         Else
             Try
                 ' Integer casts raise on text that is not numeric. The catch below shows that
                 ' message instead.
                 If CType(txtPCRStart.Text, Integer) > CType(txtPCREnd.Text, Integer) Then
-                    MessageBox.Show("The start address of the %R registers must be less than the end address.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show("The start address of the %R registers must be less than the end address.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     txtPCRStart.Focus()
                     Exit Function
                 ElseIf CType(txtPCQStart.Text, Integer) > CType(txtPCQEnd.Text, Integer) Then
-                    MessageBox.Show("The start address of the %Q registers must be less than the end address.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show("The start address of the %Q registers must be less than the end address.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     txtPCQStart.Focus()
                     Exit Function
                 End If
             Catch ex As Exception
-                MessageBox.Show(ex.Message, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.Message, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 txtPCRStart.Focus()
                 Exit Function
             End Try
@@ -1390,7 +1390,7 @@ Public Class frmMain
                             btnSave.Enabled = True
                             btnBuild.Enabled = False
                         Else
-                            MessageBox.Show("Insufficient room to add all %R tags.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            MessageBox.Show("Insufficient room to add all %R tags.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit For
                         End If
                     End If
@@ -1428,7 +1428,7 @@ Public Class frmMain
                 strStatus = CType(strStatus & myMiniDB.RetData.GetValue(inName) & " controller in the ", String)
                 strStatus = CType(strStatus & myMiniDB.RetData.GetValue(inProj) & " project.", String)
                 strStatus = strStatus & vbCr & vbCr & "Change the values and save the data."
-                MessageBox.Show(strStatus, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 txtPCRStart.Focus()
                 Exit Sub
 
@@ -1447,7 +1447,7 @@ Public Class frmMain
                 strStatus = CType(strStatus & myMiniDB.RetData.GetValue(inName) & " controller in the ", String)
                 strStatus = CType(strStatus & myMiniDB.RetData.GetValue(inProj) & " project.", String)
                 strStatus = strStatus & vbCr & vbCr & "Change the values and save the data."
-                MessageBox.Show(strStatus, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 txtPCQStart.Focus()
                 Exit Sub
 
@@ -1491,8 +1491,7 @@ Public Class frmMain
     End Sub
 
     Private Sub lvwQTags_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvwRTags.KeyDown, lvwQTags.KeyDown
-        ' Key code 46 is the Delete key.
-        If e.KeyCode = 46 Then
+        If e.KeyCode = Keys.Delete Then
             Dim inLVW As ListView
             Dim isQLV As Boolean
             Dim inItem As ListViewItem
@@ -1586,7 +1585,7 @@ Public Class frmMain
             End If
         Next
         If inBindex = -1 Then
-            MessageBox.Show("Could not find matching PACS Controller name.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Could not find matching PACS Controller name.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
         Try
@@ -1610,7 +1609,7 @@ Public Class frmMain
 
         Try
             curproj = ""
-            PLCName = "AutoPAC_" & cboPACCtrl.Text
+            PLCName = DevNamePre & cboPACCtrl.Text
             inCount = 0
             Do While inARegs.RetData.Read()
                 inCount += 1
@@ -1641,18 +1640,18 @@ Public Class frmMain
                 ' get 68 or 67 for floats and 4 or 3 otherwise, for spaces 3 and 4.
                 If inIOType < 2 Then
                     If inARegs.RetData.GetValue(inRW) = "R" Then
-                        inFC = "15"
+                        inFC = FC_WriteCoil
                     ElseIf inIOType = 0 Then
-                        inFC = "1"
+                        inFC = FC_ReadCoil
                     Else
-                        inFC = "2"
+                        inFC = FC_ReadIS
                     End If
                 Else
                     If inARegs.RetData.GetValue(inRW) = "R" Then
                         If inARegs.RetData.GetValue(inReg).ToString.EndsWith("F") Then
-                            inFC = "80"
+                            inFC = FC_WriteHRFltSwap
                         Else
-                            inFC = "16"
+                            inFC = FC_WriteReg
                         End If
                         ' inSocket is written to NumberRegs. It is 2 for floats and for every
                         ' register row flagged R, and 1 otherwise.
@@ -1660,16 +1659,16 @@ Public Class frmMain
                     Else
                         If inARegs.RetData.GetValue(inReg).ToString.EndsWith("F") Then
                             If inIOType = 3 Then
-                                inFC = "68"
+                                inFC = FC_ReadIRFltSwap
                             Else
-                                inFC = "67"
+                                inFC = FC_ReadHRFltSwap
                             End If
                             inSocket = 2
                         Else
                             If inIOType = 3 Then
-                                inFC = "4"
+                                inFC = FC_ReadIR
                             Else
-                                inFC = "3"
+                                inFC = FC_ReadHR
                             End If
                         End If
                     End If
@@ -1680,11 +1679,11 @@ Public Class frmMain
                 ' Codes 1 and 15 keep the plain address.
                 Rnum = CType(inARegs.RetData.GetValue(inAddr), Integer)
                 Select Case inFC
-                    Case "2"
+                    Case FC_ReadIS
                         Rnum += 100000
-                    Case "3", "16", "35", "48", "67", "80"
+                    Case FC_ReadHR, FC_WriteReg, FC_ReadHRFlt, FC_WriteHRFlt, FC_ReadHRFltSwap, FC_WriteHRFltSwap
                         Rnum += 400000
-                    Case "4", "36", "68"
+                    Case FC_ReadIR, FC_ReadIRFlt, FC_ReadIRFltSwap
                         Rnum += 300000
                 End Select
 
@@ -1718,7 +1717,7 @@ Public Class frmMain
 
                     If Not strIPaddr = "" Then
                         If Not FCN_VerifyIPAddress(strIPaddr, strIP, inPLCSock.iu32, strStatus) Then
-                            MessageBox.Show("Error converting IP Address. Err: " & strStatus, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show("Error converting IP Address. Err: " & strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                             Exit Sub
                         End If
                         inDeviceX += 1
@@ -1730,11 +1729,11 @@ Public Class frmMain
 
                         strIP = strIP.Replace("Field01", FCN_SqlText(CType(inARegs.RetData.GetValue(inP), String)))
                         strIP = strIP.Replace("Field02", FCN_SqlText(PLCName & "_" & inRnum.ToString))
-                        strIP = strIP.Replace("Field03", "133")
+                        strIP = strIP.Replace("Field03", PN_LanTCP)
                         strIP = strIP.Replace("Field04", inDevNode.ToString)
                         strIP = strIP.Replace("Field05", inPLCSock.i32.ToString)
-                        strIP = strIP.Replace("Field06", "502")
-                        strIP = strIP.Replace("Field07", "255")
+                        strIP = strIP.Replace("Field06", RD_Socket)
+                        strIP = strIP.Replace("Field07", RD_Timeout)
                         strIP = strIP.Replace("Field08", inFC)
                         strIP = strIP.Replace("Field09", inIOType.ToString)
                         strIP = strIP.Replace("Field10", HLO_Size.ToString)
@@ -1742,8 +1741,8 @@ Public Class frmMain
                         strIP = strIP.Replace("Field12", inRate)
                         strIP = strIP.Replace("Field13", inSocket.ToString)
                         strIP = strIP.Replace("Field14", FCN_SqlText(CType(inARegs.RetData.GetValue(inTagname), String)))
-                        strIP = strIP.Replace("Field15", "0")
-                        strIP = strIP.Replace("Field16", "0")
+                        strIP = strIP.Replace("Field15", RD_Delay)
+                        strIP = strIP.Replace("Field16", RD_Pack)
                         strIP = strIP.Replace("Field17", "0")
                         strIP = strIP.Replace("Field18", "0")
                         strIP = strIP.Replace("Field19", bolActivo)
@@ -1789,7 +1788,7 @@ Public Class frmMain
 
                     inReadAI = inARegs.RetData(inP).ToString
                     ' Clock add
-                    inFC = "16"
+                    inFC = FC_WriteReg
                     inIOType = 3
                     HLO_Size = 300002
                     inSocket = 1
@@ -1831,7 +1830,7 @@ Public Class frmMain
 
                         If Not strIPaddr = "" Then
                             If Not FCN_VerifyIPAddress(strIPaddr, strIP, inPLCSock.iu32, strStatus) Then
-                                MessageBox.Show("Error converting IP Address. Err: " & strStatus, "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                MessageBox.Show("Error converting IP Address. Err: " & strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 Exit Sub
                             End If
                             strIP = "Insert into RemoteDeviceMapping (PLC, RmtDeviceName, AXEPortNo, RemoteDevNode, RemoteIP, " & _
@@ -1842,20 +1841,20 @@ Public Class frmMain
 
                             strIP = strIP.Replace("Field01", FCN_SqlText(CType(inARegs.RetData.GetValue(inP), String)))
                             strIP = strIP.Replace("Field02", FCN_SqlText(PLCName & "_" & inRnum.ToString))
-                            strIP = strIP.Replace("Field03", "133")
+                            strIP = strIP.Replace("Field03", PN_LanTCP)
                             strIP = strIP.Replace("Field04", inDevNode.ToString)
                             strIP = strIP.Replace("Field05", inPLCSock.i32.ToString)
-                            strIP = strIP.Replace("Field06", "502")
-                            strIP = strIP.Replace("Field07", "255")
+                            strIP = strIP.Replace("Field06", RD_Socket)
+                            strIP = strIP.Replace("Field07", RD_Timeout)
                             strIP = strIP.Replace("Field08", inFC)
                             strIP = strIP.Replace("Field09", inIOType.ToString)
                             strIP = strIP.Replace("Field10", HLO_Size.ToString)
                             strIP = strIP.Replace("Field11", Rnum.ToString)
-                            strIP = strIP.Replace("Field12", "5")
+                            strIP = strIP.Replace("Field12", RD_ScanRate)
                             strIP = strIP.Replace("Field13", inSocket.ToString)
                             strIP = strIP.Replace("Field14", FCN_SqlText(inReadAI & "_CLK"))
-                            strIP = strIP.Replace("Field15", "0")
-                            strIP = strIP.Replace("Field16", "0")
+                            strIP = strIP.Replace("Field15", RD_Delay)
+                            strIP = strIP.Replace("Field16", RD_Pack)
                             strIP = strIP.Replace("Field17", "0")
                             strIP = strIP.Replace("Field18", "0")
                             strIP = strIP.Replace("Field19", bolActivo)
@@ -1889,7 +1888,7 @@ Public Class frmMain
             End Try
 
             Dim strFile As String
-            strFile = TempFolder & "\" & cboPACCtrl.Text & "_VariableImport.csv"
+            strFile = TempFolder & "\" & cboPACCtrl.Text & VI_PostFix
 
 
             Try
@@ -1934,7 +1933,7 @@ Public Class frmMain
             End Try
             hStream.Close()
             MessageBox.Show("Created " & inCount.ToString & " Remote Modbus values for " & CType(inDeviceX, String) & " device(s)." & vbCr & vbCr & "Variable import data written to " & strFile, _
-                            "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                            MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
             LogError("Created " & inCount.ToString & " Remote Modbus values for " & CType(inDeviceX, String) & " device(s) for the " & cboPACCtrl.Text & " PACSystem controller.", EventLogEntryType.Information, "", False)
         Catch ex As Exception
             LogError("Error building PACS controller data for controller " & cboPACCtrl.Text & "." & vbCr & "Err: " & ex.Message, EventLogEntryType.Error, "", True)
@@ -1981,9 +1980,9 @@ Public Class frmMain
             Dim rStr As String = cboProjects.Text & "," & cboControllers.Text
             ' These values are read back in frmMain_Load to restore the last selections. Registry
             ' errors are ignored so closing is never blocked.
-            Registry.CurrentUser.CreateSubKey("Software\CalroTix\OCPCC Workbench\UserParameters").SetValue("AXE_to_PACS_Proj_Ctrl", rStr)
+            Registry.CurrentUser.CreateSubKey("Software\CalroTix\OCPCC Workbench\UserParameters").SetValue(regLastProjCtrl, rStr)
             rStr = cboPACCtrl.Text
-            Registry.CurrentUser.CreateSubKey("Software\CalroTix\OCPCC Workbench\UserParameters").SetValue("PACS_Ctrl", rStr)
+            Registry.CurrentUser.CreateSubKey("Software\CalroTix\OCPCC Workbench\UserParameters").SetValue(regLastPACs, rStr)
         Catch
         End Try
 

@@ -38,14 +38,14 @@ Public Class frmPACSinfo
 
         str = txtName.Text.Trim
         If str = "" Then
-            MessageBox.Show("PACs controller name cannot be blank." & vbCr & vbCr & "Click 'Cancel' to exit with no changes.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("PACs controller name cannot be blank." & vbCr & vbCr & "Click 'Cancel' to exit with no changes.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             txtName.Focus()
             Exit Sub
         End If
 
         ' Check for blanks in the name
         If str.IndexOf(" ") > -1 Then
-            MessageBox.Show("PACs controller name cannot contain spaces.", "PACS Controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("PACs controller name cannot contain spaces.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             txtName.Focus()
             Exit Sub
         End If
