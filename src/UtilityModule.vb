@@ -160,21 +160,21 @@ Module UtilityModule
         End Select
     End Function
 
-    Public Function FCN_Token(ByRef tmp As String, ByVal search As String) As String
-        Dim pz As Integer
+    Public Function FCN_Token(ByRef inString As String, ByVal search As String) As String
+        Dim pos As Integer
 
-        If tmp.Length = 0 Then
-            Return (tmp)
+        If inString.Length = 0 Then
+            Return (inString)
         End If
 
-        pz = tmp.IndexOf(search)
+        pos = inString.IndexOf(search)
 
-        If pz >= 0 Then
-            FCN_Token = tmp.Substring(0, pz)
-            tmp = tmp.Substring(pz + 1)
+        If pos >= 0 Then
+            FCN_Token = inString.Substring(0, pos)
+            inString = inString.Substring(pos + 1)
         Else
-            FCN_Token = tmp
-            tmp = ""
+            FCN_Token = inString
+            inString = ""
         End If
 
     End Function
@@ -189,7 +189,6 @@ Module UtilityModule
         Dim myResult As Boolean = False
         Dim X As Long
         Dim mySubStr As String
-        Dim myAllowNeg As Boolean = AllowNegative
         ' strip leading/trailing spaces
         Dim ChkStr As String = Trim$(inNumber)
 
@@ -201,7 +200,7 @@ Module UtilityModule
                         ' ok; nothing else to do
 
                     Case "-"
-                        If myAllowNeg AndAlso X = 1 Then
+                        If AllowNegative AndAlso X = 1 Then
                             ' this is a valid negative number; once only and first char only
                         Else
                             ' otherwise, invalid 
@@ -225,8 +224,7 @@ Module UtilityModule
         ' search inArr for searchstr
         ' if found, return index; otherwise, return -1
 
-        Dim strCast As Long
-        Dim tmpInt As Long
+        Dim compareResult As Long
         Dim Low As Long
 
         ' initialize search results to "not found"
@@ -247,11 +245,11 @@ Module UtilityModule
             Do
                 Dim Midpoint As Long = (Low + High) \ 2
 
-                strCast = String.Compare(inArr(CInt(Midpoint)), SearchStr)
-                If strCast = 0L Then
+                compareResult = String.Compare(inArr(CInt(Midpoint)), SearchStr)
+                If compareResult = 0L Then
                     FCN_SearchStringArray = CInt(Midpoint)
                     Exit Do
-                ElseIf strCast = -1 Xor inverseOrder Then      ' less than
+                ElseIf compareResult = -1 Xor inverseOrder Then      ' less than
                     Low = Midpoint + 1
                 Else
                     High = Midpoint - 1

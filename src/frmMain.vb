@@ -583,10 +583,10 @@ Public Class frmMain
         cboTagMods.Visible = True
     End Sub
     Private Function FCN_GetPACCtrls()
-        Dim strIP1 As String
-        Dim strIP2 As String
-        Dim strIP3 As String
-        Dim strIP4 As String
+        Dim ip1Ordinal As Integer
+        Dim ip2Ordinal As Integer
+        Dim ip3Ordinal As Integer
+        Dim ip4Ordinal As Integer
         Dim nameOrdinal As Integer
         Dim nodeOrdinal As Integer
         Dim rateOrdinal As Integer
@@ -610,12 +610,10 @@ Public Class frmMain
             nameOrdinal = myDBconn.RetData.GetOrdinal("PACSName")
             nodeOrdinal = myDBconn.RetData.GetOrdinal("NodeNumber")
             rateOrdinal = myDBconn.RetData.GetOrdinal("ScanRate")
-            ' These variables hold column ordinals in String form. They are converted back to
-            ' Integer when the values are read.
-            strIP1 = myDBconn.RetData.GetOrdinal("IPAddr1")
-            strIP2 = myDBconn.RetData.GetOrdinal("IPAddr2")
-            strIP3 = myDBconn.RetData.GetOrdinal("IPAddr3")
-            strIP4 = myDBconn.RetData.GetOrdinal("IPAddr4")
+            ip1Ordinal = myDBconn.RetData.GetOrdinal("IPAddr1")
+            ip2Ordinal = myDBconn.RetData.GetOrdinal("IPAddr2")
+            ip3Ordinal = myDBconn.RetData.GetOrdinal("IPAddr3")
+            ip4Ordinal = myDBconn.RetData.GetOrdinal("IPAddr4")
 
             Do While myDBconn.RetData.Read()
                 inIndex = myPACs.GetUpperBound(0) + 1
@@ -623,10 +621,10 @@ Public Class frmMain
                 myPACs(inIndex).Name = CType(myDBconn.RetData.GetValue(nameOrdinal), String)
                 myPACs(inIndex).NodeNo = CType(myDBconn.RetData.GetValue(nodeOrdinal), Integer)
                 myPACs(inIndex).ScanRate = CType(myDBconn.RetData.GetValue(rateOrdinal), Integer)
-                myPACs(inIndex).IP1 = CType(myDBconn.RetData.GetValue(CType(strIP1, Integer)), String)
-                myPACs(inIndex).IP2 = CType(myDBconn.RetData.GetValue(CType(strIP2, Integer)), String)
-                myPACs(inIndex).IP3 = CType(myDBconn.RetData.GetValue(CType(strIP3, Integer)), String)
-                myPACs(inIndex).IP4 = CType(myDBconn.RetData.GetValue(CType(strIP4, Integer)), String)
+                myPACs(inIndex).IP1 = CType(myDBconn.RetData.GetValue(ip1Ordinal), String)
+                myPACs(inIndex).IP2 = CType(myDBconn.RetData.GetValue(ip2Ordinal), String)
+                myPACs(inIndex).IP3 = CType(myDBconn.RetData.GetValue(ip3Ordinal), String)
+                myPACs(inIndex).IP4 = CType(myDBconn.RetData.GetValue(ip4Ordinal), String)
             Loop
 
             cboPACCtrl.Items.Clear()
@@ -756,8 +754,8 @@ Public Class frmMain
 
     Private Sub cboPACCtrl_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboPACCtrl.SelectedIndexChanged
         Dim inName As Integer
-        Dim inA As Integer
-        Dim inP As Integer
+        Dim inProj As Integer
+        Dim inAXE As Integer
         Dim inType As Integer
         Dim inAddr As Integer
         Dim inTagname As Integer
@@ -803,8 +801,8 @@ Public Class frmMain
                 If Not myDBConn.RunSQL(ErrMsg) Then Throw New ArgumentException(ErrMsg)
 
                 inName = myDBConn.RetData.GetOrdinal("PACSName")
-                inA = myDBConn.RetData.GetOrdinal("AssocProj")
-                inP = myDBConn.RetData.GetOrdinal("AssocAXE")
+                inProj = myDBConn.RetData.GetOrdinal("AssocProj")
+                inAXE = myDBConn.RetData.GetOrdinal("AssocAXE")
                 inTagname = myDBConn.RetData.GetOrdinal("Tagname")
                 inReg = myDBConn.RetData.GetOrdinal("RegAddress")
                 inType = myDBConn.RetData.GetOrdinal("DataType")
@@ -825,8 +823,8 @@ Public Class frmMain
                     ' Column order is Project, Controller, Tagname, PLC address, source address
                     ' and R/W. btnSave_Click, FCN_MakeSortedArray and the Delete key handler all
                     ' read the columns by these positions.
-                    inItem = inWL.Items.Add(myDBConn.RetData(inA))
-                    inItem.SubItems.Add(myDBConn.RetData(inP))
+                    inItem = inWL.Items.Add(myDBConn.RetData(inProj))
+                    inItem.SubItems.Add(myDBConn.RetData(inAXE))
                     inItem.SubItems.Add(myDBConn.RetData(inTagname))
                     ' The PLC address is padded to five digits. The Delete key handler reads
                     ' exactly those five characters back.
@@ -1425,8 +1423,8 @@ Public Class frmMain
                 inProj = myMiniDB.RetData.GetOrdinal("AssocProj")
                 inName = myMiniDB.RetData.GetOrdinal("AssocAXE")
                 strStatus = "This range of %R addresses conflicts with the range used in the "
-                strStatus = CType(strStatus & myMiniDB.RetData.GetValue(inName) & " controller in the ", String)
-                strStatus = CType(strStatus & myMiniDB.RetData.GetValue(inProj) & " project.", String)
+                strStatus = strStatus & myMiniDB.RetData.GetValue(inName) & " controller in the "
+                strStatus = strStatus & myMiniDB.RetData.GetValue(inProj) & " project."
                 strStatus = strStatus & vbCr & vbCr & "Change the values and save the data."
                 MessageBox.Show(strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 txtPCRStart.Focus()
@@ -1444,8 +1442,8 @@ Public Class frmMain
                 inProj = myMiniDB.RetData.GetOrdinal("AssocProj")
                 inName = myMiniDB.RetData.GetOrdinal("AssocAXE")
                 strStatus = "This range of %Q addresses conflicts with the range used in the "
-                strStatus = CType(strStatus & myMiniDB.RetData.GetValue(inName) & " controller in the ", String)
-                strStatus = CType(strStatus & myMiniDB.RetData.GetValue(inProj) & " project.", String)
+                strStatus = strStatus & myMiniDB.RetData.GetValue(inName) & " controller in the "
+                strStatus = strStatus & myMiniDB.RetData.GetValue(inProj) & " project."
                 strStatus = strStatus & vbCr & vbCr & "Change the values and save the data."
                 MessageBox.Show(strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 txtPCQStart.Focus()
@@ -1496,7 +1494,7 @@ Public Class frmMain
             Dim isQLV As Boolean
             Dim inItem As ListViewItem
             Dim inAddr As Integer
-            Dim zeroUsed As Boolean
+            Dim isFloat As Boolean
             Select Case sender.name
                 Case lvwQTags.Name
                     inLVW = lvwQTags
@@ -1511,18 +1509,18 @@ Public Class frmMain
                 ' The first five characters are the padded PLC address written when the row was
                 ' added.
                 inAddr = CType(inItem.SubItems(3).Text.Substring(0, 5), Integer)
-                zeroUsed = False
+                isFloat = False
                 ' A float marker also frees the register after the stored address, matching how
                 ' floats are allocated.
                 If inItem.SubItems(4).Text.EndsWith("F") Then
-                    zeroUsed = True
+                    isFloat = True
                 End If
                 If isQLV Then
                     PACSQUsed(inAddr) = False
-                    If zeroUsed Then PACSQUsed(inAddr + 1) = False
+                    If isFloat Then PACSQUsed(inAddr + 1) = False
                 Else
                     PACSRused(inAddr) = False
-                    If zeroUsed Then PACSRused(inAddr + 1) = False
+                    If isFloat Then PACSRused(inAddr + 1) = False
                 End If
                 inItem.Remove()
                 btnSave.Enabled = True
@@ -1548,8 +1546,8 @@ Public Class frmMain
 
     Private Sub btnBuild_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBuild.Click
         Dim inName As Integer
-        Dim inA As Integer
-        Dim inP As Integer
+        Dim inProj As Integer
+        Dim inAXE As Integer
         Dim inTagname As Integer
         Dim inReg As Integer
         Dim inType As Integer
@@ -1560,19 +1558,19 @@ Public Class frmMain
         Dim strIP As String
         Dim inNetD As SQL_IF_MOST
         Dim strStatus As String
-        Dim inDeviceX As Integer
+        Dim inDeviceCount As Integer
         Dim inIndex As Integer
         Dim inCount As Integer
-        Dim inBindex As Integer = -1
+        Dim inPACSIndex As Integer = -1
         Dim curproj As String
-        Dim inSocket As Integer
+        Dim inNumberRegs As Integer
         Dim PLCName As String
         Dim strIPaddr As String
-        Dim inPLCSock As UtilityModule.myIntConversions
+        Dim inIPNumeric As UtilityModule.myIntConversions
         Dim inDevNode As Integer
-        Dim bolActivo As String
+        Dim strActive As String
         Dim Rnum As Integer
-        Dim HLO_Size As Integer
+        Dim inLocalAddr As Integer
         Dim inIOType As Integer
         Dim inNodeNo As Integer
         Dim inRate As String
@@ -1580,11 +1578,11 @@ Public Class frmMain
             If myPACs(inIndex).Name = cboPACCtrl.Text Then
                 inNodeNo = myPACs(inIndex).NodeNo
                 inRate = myPACs(inIndex).ScanRate.ToString
-                inBindex = inIndex
+                inPACSIndex = inIndex
                 Exit For
             End If
         Next
-        If inBindex = -1 Then
+        If inPACSIndex = -1 Then
             MessageBox.Show("Could not find matching PACS Controller name.", MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
@@ -1595,8 +1593,8 @@ Public Class frmMain
             If Not inARegs.RunSQL(strStatus) Then Throw New ArgumentException(strStatus)
 
             inName = inARegs.RetData.GetOrdinal("PACSName")
-            inA = inARegs.RetData.GetOrdinal("AssocProj")
-            inP = inARegs.RetData.GetOrdinal("AssocAXE")
+            inProj = inARegs.RetData.GetOrdinal("AssocProj")
+            inAXE = inARegs.RetData.GetOrdinal("AssocAXE")
             inTagname = inARegs.RetData.GetOrdinal("Tagname")
             inReg = inARegs.RetData.GetOrdinal("RegAddress")
             inType = inARegs.RetData.GetOrdinal("DataType")
@@ -1613,12 +1611,12 @@ Public Class frmMain
             inCount = 0
             Do While inARegs.RetData.Read()
                 inCount += 1
-                If curproj <> inARegs.RetData.GetValue(inA) Then
+                If curproj <> inARegs.RetData.GetValue(inProj) Then
                     Try
                         inNetD = Nothing
                     Catch ex As Exception
                     End Try
-                    curproj = CType(inARegs.RetData.GetValue(inA), String)
+                    curproj = CType(inARegs.RetData.GetValue(inProj), String)
                     inNetD = New SQL_IF_MOST(myMstrDBConn)
                     inNetD.Proj_Database = curproj
                     ' Rows are ordered by project, so each project's old mapping records for this
@@ -1631,9 +1629,9 @@ Public Class frmMain
                 End If
                 ' The first six characters of RegAddress are the source address. Its leading digit
                 ' is the register space. Example: "400123 F" gives 400123, which is space 4.
-                HLO_Size = CType(inARegs.RetData.GetValue(inReg).ToString.Substring(0, 6), Integer)
-                inIOType = HLO_Size \ 100000
-                inSocket = 1
+                inLocalAddr = CType(inARegs.RetData.GetValue(inReg).ToString.Substring(0, 6), Integer)
+                inIOType = inLocalAddr \ 100000
+                inNumberRegs = 1
                 ' Function codes are chosen from the space, the R/W flag and the float marker. %Q
                 ' rows flagged R get 15. Other %Q rows get 1 for space 0 and 2 for space 1.
                 ' Register rows flagged R get 80 for floats and 16 otherwise. Other register rows
@@ -1653,9 +1651,9 @@ Public Class frmMain
                         Else
                             inFC = FC_WriteReg
                         End If
-                        ' inSocket is written to NumberRegs. It is 2 for floats and for every
-                        ' register row flagged R, and 1 otherwise.
-                        inSocket = 2
+                        ' NumberRegs is 2 for floats and for every register row flagged R, and 1
+                        ' otherwise.
+                        inNumberRegs = 2
                     Else
                         If inARegs.RetData.GetValue(inReg).ToString.EndsWith("F") Then
                             If inIOType = 3 Then
@@ -1663,7 +1661,7 @@ Public Class frmMain
                             Else
                                 inFC = FC_ReadHRFltSwap
                             End If
-                            inSocket = 2
+                            inNumberRegs = 2
                         Else
                             If inIOType = 3 Then
                                 inFC = FC_ReadIR
@@ -1690,62 +1688,62 @@ Public Class frmMain
                 ' This count is reset for every row. Each row inserts one record per non-empty IP
                 ' address, so the final value is the number of configured addresses, or 0 when
                 ' there are no rows.
-                inDeviceX = 0
+                inDeviceCount = 0
                 ' Each of the four IP addresses becomes its own device. The node number is NodeNo
                 ' plus the slot index minus one, and only the first device is marked active. Slots
                 ' with an empty address are skipped.
-                For inRnum As Integer = 1 To 4
+                For inDeviceNo As Integer = 1 To 4
                     strIPaddr = ""
-                    Select Case inRnum
+                    Select Case inDeviceNo
                         Case 1
-                            strIPaddr = myPACs(inBindex).IP1.Trim
+                            strIPaddr = myPACs(inPACSIndex).IP1.Trim
                             inDevNode = inNodeNo
-                            bolActivo = "Y"
+                            strActive = "Y"
                         Case 2
-                            strIPaddr = myPACs(inBindex).IP2.Trim
+                            strIPaddr = myPACs(inPACSIndex).IP2.Trim
                             inDevNode = inNodeNo + 1
-                            bolActivo = "N"
+                            strActive = "N"
                         Case 3
-                            strIPaddr = myPACs(inBindex).IP3.Trim
+                            strIPaddr = myPACs(inPACSIndex).IP3.Trim
                             inDevNode = inNodeNo + 2
-                            bolActivo = "N"
+                            strActive = "N"
                         Case 4
-                            strIPaddr = myPACs(inBindex).IP4.Trim
+                            strIPaddr = myPACs(inPACSIndex).IP4.Trim
                             inDevNode = inNodeNo + 3
-                            bolActivo = "N"
+                            strActive = "N"
                     End Select
 
                     If Not strIPaddr = "" Then
-                        If Not FCN_VerifyIPAddress(strIPaddr, strIP, inPLCSock.iu32, strStatus) Then
+                        If Not FCN_VerifyIPAddress(strIPaddr, strIP, inIPNumeric.iu32, strStatus) Then
                             MessageBox.Show("Error converting IP Address. Err: " & strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                             Exit Sub
                         End If
-                        inDeviceX += 1
+                        inDeviceCount += 1
                         strIP = "Insert into RemoteDeviceMapping (PLC, RmtDeviceName, AXEPortNo, RemoteDevNode, RemoteIP, " & _
             "RemoteSocket, ResponseTimeOut, FunctionCode, LocalRegSpace, LocalRegAddr, RemoteRegAddr, ScanRate, " & _
             "NumberRegs, Point_ID, CommandDelay, PackMethod, RemoteDevNode_BU, RemoteIP_BU, Active)  Values ('Field01','Field02','Field03','Field04'" & _
             ",'Field05','Field06','Field07','Field08','Field09','Field10','Field11','Field12','Field13','Field14','" & _
             "Field15','Field16','Field17','Field18','Field19')"
 
-                        strIP = strIP.Replace("Field01", FCN_SqlText(CType(inARegs.RetData.GetValue(inP), String)))
-                        strIP = strIP.Replace("Field02", FCN_SqlText(PLCName & "_" & inRnum.ToString))
+                        strIP = strIP.Replace("Field01", FCN_SqlText(CType(inARegs.RetData.GetValue(inAXE), String)))
+                        strIP = strIP.Replace("Field02", FCN_SqlText(PLCName & "_" & inDeviceNo.ToString))
                         strIP = strIP.Replace("Field03", PN_LanTCP)
                         strIP = strIP.Replace("Field04", inDevNode.ToString)
-                        strIP = strIP.Replace("Field05", inPLCSock.i32.ToString)
+                        strIP = strIP.Replace("Field05", inIPNumeric.i32.ToString)
                         strIP = strIP.Replace("Field06", RD_Socket)
                         strIP = strIP.Replace("Field07", RD_Timeout)
                         strIP = strIP.Replace("Field08", inFC)
                         strIP = strIP.Replace("Field09", inIOType.ToString)
-                        strIP = strIP.Replace("Field10", HLO_Size.ToString)
+                        strIP = strIP.Replace("Field10", inLocalAddr.ToString)
                         strIP = strIP.Replace("Field11", Rnum.ToString)
                         strIP = strIP.Replace("Field12", inRate)
-                        strIP = strIP.Replace("Field13", inSocket.ToString)
+                        strIP = strIP.Replace("Field13", inNumberRegs.ToString)
                         strIP = strIP.Replace("Field14", FCN_SqlText(CType(inARegs.RetData.GetValue(inTagname), String)))
                         strIP = strIP.Replace("Field15", RD_Delay)
                         strIP = strIP.Replace("Field16", RD_Pack)
                         strIP = strIP.Replace("Field17", "0")
                         strIP = strIP.Replace("Field18", "0")
-                        strIP = strIP.Replace("Field19", bolActivo)
+                        strIP = strIP.Replace("Field19", strActive)
                         inNetD.SQLString = strIP
                         If Not inNetD.RunSQL(strStatus) Then Throw New ArgumentException("Error removing PACs Device from " & curproj & "." & vbCr & "Err: " & strStatus)
 
@@ -1764,16 +1762,16 @@ Public Class frmMain
                 If Not inARegs.RunSQL(strStatus) Then Throw New ArgumentException(strStatus)
 
                 inName = inARegs.RetData.GetOrdinal("PACSName")
-                inA = inARegs.RetData.GetOrdinal("AssocProj")
-                inP = inARegs.RetData.GetOrdinal("AssocAXE")
+                inProj = inARegs.RetData.GetOrdinal("AssocProj")
+                inAXE = inARegs.RetData.GetOrdinal("AssocAXE")
             Catch ex As Exception
                 LogError("Error retrieving PACS associated controller data for controller " & cboPACCtrl.Text & "." & vbCr & "Err: " & ex.Message, EventLogEntryType.Error, "", True)
                 Exit Sub
             End Try
 
-            Dim inReadAI As String
+            Dim inAXEName As String
             Dim inIgn As String
-            Dim intSD As String
+            Dim strRStart As String
 
             Try
                 Do While inARegs.RetData.Read()
@@ -1781,55 +1779,55 @@ Public Class frmMain
                         inNetD = Nothing
                     Catch ex As Exception
                     End Try
-                    curproj = CType(inARegs.RetData.GetValue(inA), String)
+                    curproj = CType(inARegs.RetData.GetValue(inProj), String)
                     inNetD = New SQL_IF_MOST(myMstrDBConn)
                     inNetD.Proj_Database = curproj
 
 
-                    inReadAI = inARegs.RetData(inP).ToString
+                    inAXEName = inARegs.RetData(inAXE).ToString
                     ' Clock add
                     inFC = FC_WriteReg
                     inIOType = 3
-                    HLO_Size = 300002
-                    inSocket = 1
+                    inLocalAddr = 300002
+                    inNumberRegs = 1
 
-                    ' Only the %R start is used here, and it lands in intSD. If a pair has no
-                    ' saved reserved area, intSD stays empty and CInt raises. That ends the build
+                    ' Only the %R start is used here, and it lands in strRStart. If a pair has no
+                    ' saved reserved area, strRStart stays empty and CInt raises. That ends the build
                     ' with a logged error.
-                    Call ReadAXEInfo(cboPACCtrl.Text, curproj, inReadAI, inIgn, inIgn, intSD, inIgn)
+                    Call ReadAXEInfo(cboPACCtrl.Text, curproj, inAXEName, inIgn, inIgn, strRStart, inIgn)
 
 
                     ' Real add
-                    For inRnum As Integer = 1 To 4
+                    For inDeviceNo As Integer = 1 To 4
                         strIPaddr = ""
                         ' Each device gets its own register, from %R start to start+3 plus 400000.
                         ' This is the block lvwRTags_DragDrop leaves free. Example: a start of 100
                         ' gives 400100 to 400103.
-                        Rnum = CInt(intSD) + 400000
-                        Select Case inRnum
+                        Rnum = CInt(strRStart) + 400000
+                        Select Case inDeviceNo
                             Case 1
-                                strIPaddr = myPACs(inBindex).IP1.Trim
+                                strIPaddr = myPACs(inPACSIndex).IP1.Trim
                                 inDevNode = inNodeNo
-                                bolActivo = "Y"
+                                strActive = "Y"
                             Case 2
-                                strIPaddr = myPACs(inBindex).IP2.Trim
+                                strIPaddr = myPACs(inPACSIndex).IP2.Trim
                                 Rnum += 1
                                 inDevNode = inNodeNo + 1
-                                bolActivo = "N"
+                                strActive = "N"
                             Case 3
-                                strIPaddr = myPACs(inBindex).IP3.Trim
+                                strIPaddr = myPACs(inPACSIndex).IP3.Trim
                                 Rnum += 2
                                 inDevNode = inNodeNo + 2
-                                bolActivo = "N"
+                                strActive = "N"
                             Case 4
-                                strIPaddr = myPACs(inBindex).IP4.Trim
+                                strIPaddr = myPACs(inPACSIndex).IP4.Trim
                                 Rnum += 3
                                 inDevNode = inNodeNo + 3
-                                bolActivo = "N"
+                                strActive = "N"
                         End Select
 
                         If Not strIPaddr = "" Then
-                            If Not FCN_VerifyIPAddress(strIPaddr, strIP, inPLCSock.iu32, strStatus) Then
+                            If Not FCN_VerifyIPAddress(strIPaddr, strIP, inIPNumeric.iu32, strStatus) Then
                                 MessageBox.Show("Error converting IP Address. Err: " & strStatus, MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 Exit Sub
                             End If
@@ -1839,25 +1837,25 @@ Public Class frmMain
 ",'Field05','Field06','Field07','Field08','Field09','Field10','Field11','Field12','Field13','Field14','" & _
 "Field15','Field16','Field17','Field18','Field19')"
 
-                            strIP = strIP.Replace("Field01", FCN_SqlText(CType(inARegs.RetData.GetValue(inP), String)))
-                            strIP = strIP.Replace("Field02", FCN_SqlText(PLCName & "_" & inRnum.ToString))
+                            strIP = strIP.Replace("Field01", FCN_SqlText(CType(inARegs.RetData.GetValue(inAXE), String)))
+                            strIP = strIP.Replace("Field02", FCN_SqlText(PLCName & "_" & inDeviceNo.ToString))
                             strIP = strIP.Replace("Field03", PN_LanTCP)
                             strIP = strIP.Replace("Field04", inDevNode.ToString)
-                            strIP = strIP.Replace("Field05", inPLCSock.i32.ToString)
+                            strIP = strIP.Replace("Field05", inIPNumeric.i32.ToString)
                             strIP = strIP.Replace("Field06", RD_Socket)
                             strIP = strIP.Replace("Field07", RD_Timeout)
                             strIP = strIP.Replace("Field08", inFC)
                             strIP = strIP.Replace("Field09", inIOType.ToString)
-                            strIP = strIP.Replace("Field10", HLO_Size.ToString)
+                            strIP = strIP.Replace("Field10", inLocalAddr.ToString)
                             strIP = strIP.Replace("Field11", Rnum.ToString)
                             strIP = strIP.Replace("Field12", RD_ScanRate)
-                            strIP = strIP.Replace("Field13", inSocket.ToString)
-                            strIP = strIP.Replace("Field14", FCN_SqlText(inReadAI & "_CLK"))
+                            strIP = strIP.Replace("Field13", inNumberRegs.ToString)
+                            strIP = strIP.Replace("Field14", FCN_SqlText(inAXEName & "_CLK"))
                             strIP = strIP.Replace("Field15", RD_Delay)
                             strIP = strIP.Replace("Field16", RD_Pack)
                             strIP = strIP.Replace("Field17", "0")
                             strIP = strIP.Replace("Field18", "0")
-                            strIP = strIP.Replace("Field19", bolActivo)
+                            strIP = strIP.Replace("Field19", strActive)
                             inNetD.SQLString = strIP
                             If Not inNetD.RunSQL(strStatus) Then Throw New ArgumentException("Error removing PACs Device from " & curproj & "." & vbCr & "Err: " & strStatus)
 
@@ -1932,9 +1930,9 @@ Public Class frmMain
                 Exit Sub
             End Try
             hStream.Close()
-            MessageBox.Show("Created " & inCount.ToString & " Remote Modbus values for " & CType(inDeviceX, String) & " device(s)." & vbCr & vbCr & "Variable import data written to " & strFile, _
+            MessageBox.Show("Created " & inCount.ToString & " Remote Modbus values for " & inDeviceCount.ToString & " device(s)." & vbCr & vbCr & "Variable import data written to " & strFile, _
                             MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
-            LogError("Created " & inCount.ToString & " Remote Modbus values for " & CType(inDeviceX, String) & " device(s) for the " & cboPACCtrl.Text & " PACSystem controller.", EventLogEntryType.Information, "", False)
+            LogError("Created " & inCount.ToString & " Remote Modbus values for " & inDeviceCount.ToString & " device(s) for the " & cboPACCtrl.Text & " PACSystem controller.", EventLogEntryType.Information, "", False)
         Catch ex As Exception
             LogError("Error building PACS controller data for controller " & cboPACCtrl.Text & "." & vbCr & "Err: " & ex.Message, EventLogEntryType.Error, "", True)
         End Try

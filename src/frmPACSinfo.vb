@@ -32,7 +32,7 @@ Public Class frmPACSinfo
 
     Private Sub btnApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnApply.Click, mnuApply.Click
 
-        Dim intCtr As Integer, lngLCV As UInteger, txtBx As TextBox
+        Dim intCtr As Integer, inIPNumeric As UInteger, txtBx As TextBox
         Dim errorDesc As String
         Dim str As String
 
@@ -98,7 +98,7 @@ Public Class frmPACSinfo
                     txtBx = txtIP4
             End Select
             If txtBx.Text.Trim.Length > 0 Then
-                If Not FCN_VerifyIPAddress(txtBx.Text, str, lngLCV, errorDesc) Then
+                If Not FCN_VerifyIPAddress(txtBx.Text, str, inIPNumeric, errorDesc) Then
                     ' The same message is shown whatever FCN_VerifyIPAddress reports.
                     MessageBox.Show("The Remote IP Address must be in the form xxx.xxx.xxx.xxx" & vbCr & _
                                         "where each value for xxx must be between 0 and 255.", "PACS controller", MessageBoxButtons.OK, MessageBoxIcon.Warning)
